@@ -34,7 +34,7 @@ Module bsCloseExplorerWindows
 
     Private Declare Auto Function FindWindowEx Lib "user32" Alias _
         "FindWindowEx" (ByVal parentHandle As Integer, ByVal childAfter _
-        As Integer, ByVal lclassName As String, ByVal windowTitle As String) As Integer
+        As Integer, <MarshalAs(UnmanagedType.LPTStr)> ByVal lclassName As String, ByVal windowTitle As String) As Integer
 
     <DllImport("user32.dll", SetLastError:=True)>
     Private Function PostMessage(ByVal hWnd As IntPtr, <MarshalAs(UnmanagedType.U4)> ByVal Msg As UInteger, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Boolean

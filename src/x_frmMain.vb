@@ -152,5 +152,10 @@ Public Class x_frmMain
         End If
     End Sub
 
+    Private Sub cmdExit_Click(sender As Object, e As EventArgs) Handles cmdExit.Click
+        ' Closing ends ShowDialog, so ShowMe returns to its caller.
+        Me.Close()
+    End Sub
+
 
 End Class
