@@ -8,7 +8,6 @@
 #include <X11/Xlib.h>
 #include <X11/extensions/XRes.h>
 #include <stdint.h>
-#include <stdlib.h>
 #include <string.h>
 
 #define WM_CLOSE 0x10
@@ -34,13 +33,24 @@ static char *window_name(void *hWnd)
     return name;
 }
 
+/* The top-level windows, in stacking order, to be freed with XFree, or NULL when there are none. */
+static Window *top_level_windows(unsigned int *count)
+{
+    Window root, parent, *children = NULL;
+
+    *count = 0;
+    if (!display() || !XQueryTree(display(), DefaultRootWindow(display()), &root, &parent, &children, count))
+        return NULL;
+    return children;
+}
+
 /* Calls enumFunc for each top-level window, in stacking order, until it returns False. */
 int EnumWindows(EnumWindowsProc enumFunc, int lParam)
 {
-    Window root, parent, *children = NULL;
     unsigned int count, i;
+    Window *children = top_level_windows(&count);
 
-    if (!display() || !XQueryTree(display(), DefaultRootWindow(display()), &root, &parent, &children, &count))
+    if (!display())
         return 0;
     for (i = 0; i < count && enumFunc((void *)(uintptr_t)children[i], lParam); i++)
         ;
@@ -116,12 +126,10 @@ unsigned int GetWindowThreadProcessId(void *hWnd, unsigned int *lpdwProcessId)
  * class (the program passes none); the first top-level window whose title is windowTitle. */
 int FindWindowEx(int parentHandle, int childAfter, const char *lclassName, const char *windowTitle)
 {
-    Window root, parent, *children = NULL, found = 0;
     unsigned int count, i;
+    Window *children = top_level_windows(&count), found = 0;
     char *name;
 
-    if (!display() || !XQueryTree(display(), DefaultRootWindow(display()), &root, &parent, &children, &count))
-        return 0;
     for (i = 0; i < count && !found; i++) {
         name = window_name((void *)(uintptr_t)children[i]);
         if (name && strcmp(name, windowTitle) == 0)
