@@ -34,7 +34,7 @@ Module bsCloseExplorerWindows
 
     Private Declare Auto Function FindWindowEx Lib "user32" Alias _
         "FindWindowEx" (ByVal parentHandle As Integer, ByVal childAfter _
-        As Integer, <MarshalAs(UnmanagedType.LPTStr)> ByVal lclassName As String, ByVal windowTitle As String) As Integer
+        As Integer, ByVal lclassName As String, ByVal windowTitle As String) As Integer
 
     <DllImport("user32.dll", SetLastError:=True)>
     Private Function PostMessage(ByVal hWnd As IntPtr, <MarshalAs(UnmanagedType.U4)> ByVal Msg As UInteger, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Boolean
@@ -48,7 +48,7 @@ Module bsCloseExplorerWindows
     Private Function GetShellWindow() As IntPtr
     End Function
 
-    <DllImport("USER32.DLL")>
+    <DllImport("USER32.DLL", CharSet:=CharSet.Auto)>
     Private Function GetWindowText(ByVal hWnd As IntPtr, ByVal lpString As StringBuilder, ByVal nMaxCount As Integer) As Integer
     End Function
 
@@ -110,16 +110,12 @@ Module bsCloseExplorerWindows
 
     End Function
 
-    Public Sub CloseWindow(sName As String)
+    Public Sub CloseWindow(hWnd As IntPtr)
 
         Try
             Dim vn As IntPtr = New IntPtr(&H0)
             Dim vn2 As IntPtr = New IntPtr(&H0)
-            Dim hWnd As IntPtr
 
-            ' The window is found by exact title, not by the enumerated handle, so the first
-            ' top-level window with that title gets the message.
-            hWnd = FindWindowEx(0, 0, Nothing, sName)
             ' PostMessage returns without waiting, so the window may still be open after this
             ' call.
             PostMessage(hWnd, WM_CLOSE, vn, vn2)
@@ -145,11 +141,11 @@ Module bsCloseExplorerWindows
                     If p.ProcessName.ToLower = "explorer" Then
                         Dim dictProcesses As Dictionary(Of IntPtr, String)
                         dictProcesses = GetOpenWindowsFromPID(p.Id)
-                        ' Stops at the first explorer process with no visible titled window;
-                        ' only that case makes the function return True.
+                        ' An explorer process with no visible titled window is skipped, and only
+                        ' that case makes the function return True.
                         If dictProcesses.Count < 1 Then
                             bConverted = True
-                            Exit For
+                            Continue For
                         End If
 
                         For Each kvp As KeyValuePair(Of IntPtr, String) In dictProcesses
@@ -157,7 +153,7 @@ Module bsCloseExplorerWindows
                             Dim sExplorerTitle As String = kvp.Value
                             ' Blocks on each title until the user dismisses the box.
                             MsgBox(sExplorerTitle)
-                            CloseWindow(sExplorerTitle)
+                            CloseWindow(kvp.Key)
                         Next
 
                     End If

@@ -39,20 +39,23 @@ Public Class x_frmMain
                         Dim regCMH As RegistryKey = regionalsettings.OpenSubKey("ContextMenuHandlers", True)
                         If regCMH Is Nothing = False Then
                             UpdateStatusBoxDWG(regCMH.ToString & " exists")
-                            Dim key1 As RegistryKey = regionalsettings.OpenSubKey("clsAutoCADFileTypeHandlerDWG", True)
+                            Dim key1 As RegistryKey = regCMH.OpenSubKey("clsAutoCADFileTypeHandlerDWG", True)
                             If key1 Is Nothing = False Then
                                 UpdateStatusBoxDWG(key1.ToString & " exists")
                                 ' An empty value name writes the key's default value.
                                 key1.SetValue("", sProgID)
                                 UpdateStatusBoxDWG("Setting the default value for " & key1.ToString & " to " & sProgID)
+                                key1.Close()
                             Else
-                                UpdateStatusBoxDWG(regionalsettings.ToString & "\clsAutoCADFileTypeHandlerDWG does not exist")
+                                UpdateStatusBoxDWG(regCMH.ToString & "\clsAutoCADFileTypeHandlerDWG does not exist")
                                 AutoClose = False
                             End If
+                            regCMH.Close()
                         Else
                             UpdateStatusBoxDWG(regionalsettings.ToString & "\ContextMenuHandlers does not exist")
                             AutoClose = False
                         End If
+                        regionalsettings.Close()
                     Else
                         UpdateStatusBoxDWG("HKEY_CLASSES_ROOT\" & sProgID & "\shellex does not exist")
                         AutoClose = False
@@ -92,19 +95,22 @@ Public Class x_frmMain
                         Dim regCMH As RegistryKey = regionalsettings.OpenSubKey("ContextMenuHandlers", True)
                         If regCMH Is Nothing = False Then
                             UpdateStatusBoxDXF(regCMH.ToString & " exists")
-                            Dim key1 As RegistryKey = regionalsettings.OpenSubKey("clsAutoCADFileTypeHandlerDWG", True)
+                            Dim key1 As RegistryKey = regCMH.OpenSubKey("clsAutoCADFileTypeHandlerDWG", True)
                             If key1 Is Nothing = False Then
                                 UpdateStatusBoxDXF(key1.ToString & " exists")
                                 key1.SetValue("", sProgID)
                                 UpdateStatusBoxDXF("Setting the default value for " & key1.ToString & " to " & sProgID)
+                                key1.Close()
                             Else
-                                UpdateStatusBoxDXF(regionalsettings.ToString & "\clsAutoCADFileTypeHandlerDWG does not exist")
+                                UpdateStatusBoxDXF(regCMH.ToString & "\clsAutoCADFileTypeHandlerDWG does not exist")
                                 AutoClose = False
                             End If
+                            regCMH.Close()
                         Else
                             UpdateStatusBoxDXF(regionalsettings.ToString & "\ContextMenuHandlers does not exist")
                             AutoClose = False
                         End If
+                        regionalsettings.Close()
                     Else
                         UpdateStatusBoxDXF("HKEY_CLASSES_ROOT\" & sProgID & "\shellex does not exist")
                         AutoClose = False

@@ -122,26 +122,6 @@ unsigned int GetWindowThreadProcessId(void *hWnd, unsigned int *lpdwProcessId)
     return (unsigned int)pid;
 }
 
-/* Only the form the program calls is served: the desktop as parent, from the first child, any
- * class (the program passes none); the first top-level window whose title is windowTitle. */
-int FindWindowEx(int parentHandle, int childAfter, const char *lclassName, const char *windowTitle)
-{
-    unsigned int count, i;
-    Window *children = top_level_windows(&count), found = 0;
-    char *name;
-
-    for (i = 0; i < count && !found; i++) {
-        name = window_name((void *)(uintptr_t)children[i]);
-        if (name && strcmp(name, windowTitle) == 0)
-            found = children[i];
-        if (name)
-            XFree(name);
-    }
-    if (children)
-        XFree(children);
-    return (int)found;
-}
-
 /* WM_CLOSE becomes X11's way to ask a window to close: a WM_PROTOCOLS client message naming
  * WM_DELETE_WINDOW. Other messages are not served. */
 int PostMessage(void *hWnd, unsigned int Msg, intptr_t wParam, intptr_t lParam)

@@ -33,13 +33,13 @@ Public Class bsCloseExplorerWindowsTests
     End Sub
 
     <Fact>
-    Public Sub CloseWindowClosesTheWindowWithThatTitle()
+    Public Sub CloseWindowClosesTheWindowWithThatHandle()
         Dim bClosed As Boolean = False
         Using frm As New Form With {.Text = "torleRex close me"}
             AddHandler frm.FormClosed, Sub() bClosed = True
             frm.Show()
             Assert.True(WaitFor(Function() OwnTitles().Contains("torleRex close me")))
-            CloseWindow("torleRex close me")
+            CloseWindow(frm.Handle)
             Assert.True(WaitFor(Function() bClosed))
         End Using
     End Sub

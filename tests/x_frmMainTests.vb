@@ -20,12 +20,12 @@ Public Class x_frmMainTests
         End Using
         Using shellex = Registry.ClassesRoot.CreateSubKey(psProgID & "\shellex")
             shellex.CreateSubKey("ContextMenuHandlers").Close()
-            If pbHandler Then shellex.CreateSubKey("clsAutoCADFileTypeHandlerDWG").Close()
+            If pbHandler Then shellex.CreateSubKey("ContextMenuHandlers\clsAutoCADFileTypeHandlerDWG").Close()
         End Using
     End Sub
 
     Private Shared Function HandlerValue(psProgID As String) As Object
-        Using handler = Registry.ClassesRoot.OpenSubKey(psProgID & "\shellex\clsAutoCADFileTypeHandlerDWG")
+        Using handler = Registry.ClassesRoot.OpenSubKey(psProgID & "\shellex\ContextMenuHandlers\clsAutoCADFileTypeHandlerDWG")
             Return handler.GetValue("")
         End Using
     End Function
@@ -71,7 +71,7 @@ Public Class x_frmMainTests
             frm.ShowMe(True)
         End Using
         Assert.False(bAutoClose)
-        Assert.Contains("DWG: HKEY_CLASSES_ROOT\torlerextest.dwg\shellex\clsAutoCADFileTypeHandlerDWG does not exist", sLog)
+        Assert.Contains("DWG: HKEY_CLASSES_ROOT\torlerextest.dwg\shellex\ContextMenuHandlers\clsAutoCADFileTypeHandlerDWG does not exist", sLog, StringComparison.OrdinalIgnoreCase)
         Assert.Contains("DXF: sProgID is zero length", sLog)
     End Sub
 
