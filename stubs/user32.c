@@ -33,29 +33,21 @@ static char *window_name(void *hWnd)
     return name;
 }
 
-/* The top-level windows, in stacking order, to be freed with XFree, or NULL when there are none. */
-static Window *top_level_windows(unsigned int *count)
-{
-    Window root, parent, *children = NULL;
-
-    *count = 0;
-    if (!display() || !XQueryTree(display(), DefaultRootWindow(display()), &root, &parent, &children, count))
-        return NULL;
-    return children;
-}
-
-/* Calls enumFunc for each top-level window, in stacking order, until it returns False. */
+/* Calls enumFunc for each top-level window (the root window's children), in stacking order,
+ * until it returns False. */
 int EnumWindows(EnumWindowsProc enumFunc, int lParam)
 {
+    Window root, parent, *children = NULL;
     unsigned int count, i;
-    Window *children = top_level_windows(&count);
 
     if (!display())
         return 0;
-    for (i = 0; i < count && enumFunc((void *)(uintptr_t)children[i], lParam); i++)
-        ;
-    if (children)
-        XFree(children);
+    if (XQueryTree(display(), DefaultRootWindow(display()), &root, &parent, &children, &count)) {
+        for (i = 0; i < count && enumFunc((void *)(uintptr_t)children[i], lParam); i++)
+            ;
+        if (children)
+            XFree(children);
+    }
     return 1;
 }
 
