@@ -33,10 +33,10 @@ Public Class x_frmMain
                     UpdateStatusBoxDWG("HKEY_Classes_root/" & sProgID & " exists")
                     ' Opened read-only; write access is asked for only on the subkeys opened from
                     ' it.
-                    Dim regionalsettings As RegistryKey = Registry.ClassesRoot.OpenSubKey(sProgID & "\shellex")
-                    If regionalsettings Is Nothing = False Then
-                        UpdateStatusBoxDWG(regionalsettings.ToString & " exists")
-                        Dim regCMH As RegistryKey = regionalsettings.OpenSubKey("ContextMenuHandlers", True)
+                    Dim regShellEx As RegistryKey = Registry.ClassesRoot.OpenSubKey(sProgID & "\shellex")
+                    If regShellEx Is Nothing = False Then
+                        UpdateStatusBoxDWG(regShellEx.ToString & " exists")
+                        Dim regCMH As RegistryKey = regShellEx.OpenSubKey("ContextMenuHandlers", True)
                         If regCMH Is Nothing = False Then
                             UpdateStatusBoxDWG(regCMH.ToString & " exists")
                             Dim key1 As RegistryKey = regCMH.OpenSubKey("clsAutoCADFileTypeHandlerDWG", True)
@@ -52,10 +52,10 @@ Public Class x_frmMain
                             End If
                             regCMH.Close()
                         Else
-                            UpdateStatusBoxDWG(regionalsettings.ToString & "\ContextMenuHandlers does not exist")
+                            UpdateStatusBoxDWG(regShellEx.ToString & "\ContextMenuHandlers does not exist")
                             AutoClose = False
                         End If
-                        regionalsettings.Close()
+                        regShellEx.Close()
                     Else
                         UpdateStatusBoxDWG("HKEY_CLASSES_ROOT\" & sProgID & "\shellex does not exist")
                         AutoClose = False
@@ -89,10 +89,10 @@ Public Class x_frmMain
                 'find the new destination
                 If DoesKeyExist(RegType.CLASSESROOT, sProgID) Then
                     UpdateStatusBoxDXF("HKEY_Classes_root/" & sProgID & " exists")
-                    Dim regionalsettings As RegistryKey = Registry.ClassesRoot.OpenSubKey(sProgID & "\shellex")
-                    If regionalsettings Is Nothing = False Then
-                        UpdateStatusBoxDXF(regionalsettings.ToString & " exists")
-                        Dim regCMH As RegistryKey = regionalsettings.OpenSubKey("ContextMenuHandlers", True)
+                    Dim regShellEx As RegistryKey = Registry.ClassesRoot.OpenSubKey(sProgID & "\shellex")
+                    If regShellEx Is Nothing = False Then
+                        UpdateStatusBoxDXF(regShellEx.ToString & " exists")
+                        Dim regCMH As RegistryKey = regShellEx.OpenSubKey("ContextMenuHandlers", True)
                         If regCMH Is Nothing = False Then
                             UpdateStatusBoxDXF(regCMH.ToString & " exists")
                             Dim key1 As RegistryKey = regCMH.OpenSubKey("clsAutoCADFileTypeHandlerDWG", True)
@@ -107,10 +107,10 @@ Public Class x_frmMain
                             End If
                             regCMH.Close()
                         Else
-                            UpdateStatusBoxDXF(regionalsettings.ToString & "\ContextMenuHandlers does not exist")
+                            UpdateStatusBoxDXF(regShellEx.ToString & "\ContextMenuHandlers does not exist")
                             AutoClose = False
                         End If
-                        regionalsettings.Close()
+                        regShellEx.Close()
                     Else
                         UpdateStatusBoxDXF("HKEY_CLASSES_ROOT\" & sProgID & "\shellex does not exist")
                         AutoClose = False
