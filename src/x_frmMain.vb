@@ -39,13 +39,13 @@ Public Class x_frmMain
                         Dim regCMH As RegistryKey = regShellEx.OpenSubKey("ContextMenuHandlers", True)
                         If regCMH Is Nothing = False Then
                             UpdateStatusBoxDWG(regCMH.ToString & " exists")
-                            Dim key1 As RegistryKey = regCMH.OpenSubKey("clsAutoCADFileTypeHandlerDWG", True)
-                            If key1 Is Nothing = False Then
-                                UpdateStatusBoxDWG(key1.ToString & " exists")
+                            Dim regHandler As RegistryKey = regCMH.OpenSubKey("clsAutoCADFileTypeHandlerDWG", True)
+                            If regHandler Is Nothing = False Then
+                                UpdateStatusBoxDWG(regHandler.ToString & " exists")
                                 ' An empty value name writes the key's default value.
-                                key1.SetValue("", sProgID)
-                                UpdateStatusBoxDWG("Setting the default value for " & key1.ToString & " to " & sProgID)
-                                key1.Close()
+                                regHandler.SetValue("", sProgID)
+                                UpdateStatusBoxDWG("Setting the default value for " & regHandler.ToString & " to " & sProgID)
+                                regHandler.Close()
                             Else
                                 UpdateStatusBoxDWG(regCMH.ToString & "\clsAutoCADFileTypeHandlerDWG does not exist")
                                 AutoClose = False
@@ -95,12 +95,12 @@ Public Class x_frmMain
                         Dim regCMH As RegistryKey = regShellEx.OpenSubKey("ContextMenuHandlers", True)
                         If regCMH Is Nothing = False Then
                             UpdateStatusBoxDXF(regCMH.ToString & " exists")
-                            Dim key1 As RegistryKey = regCMH.OpenSubKey("clsAutoCADFileTypeHandlerDWG", True)
-                            If key1 Is Nothing = False Then
-                                UpdateStatusBoxDXF(key1.ToString & " exists")
-                                key1.SetValue("", sProgID)
-                                UpdateStatusBoxDXF("Setting the default value for " & key1.ToString & " to " & sProgID)
-                                key1.Close()
+                            Dim regHandler As RegistryKey = regCMH.OpenSubKey("clsAutoCADFileTypeHandlerDWG", True)
+                            If regHandler Is Nothing = False Then
+                                UpdateStatusBoxDXF(regHandler.ToString & " exists")
+                                regHandler.SetValue("", sProgID)
+                                UpdateStatusBoxDXF("Setting the default value for " & regHandler.ToString & " to " & sProgID)
+                                regHandler.Close()
                             Else
                                 UpdateStatusBoxDXF(regCMH.ToString & "\clsAutoCADFileTypeHandlerDWG does not exist")
                                 AutoClose = False
