@@ -113,12 +113,9 @@ Module bsCloseExplorerWindows
     Public Sub CloseWindow(hWnd As IntPtr)
 
         Try
-            Dim vn As IntPtr = New IntPtr(&H0)
-            Dim vn2 As IntPtr = New IntPtr(&H0)
-
             ' PostMessage returns without waiting, so the window may still be open after this
             ' call.
-            PostMessage(hWnd, WM_CLOSE, vn, vn2)
+            PostMessage(hWnd, WM_CLOSE, IntPtr.Zero, IntPtr.Zero)
 
         Catch ex As Exception
             Console.WriteLine("{0} {1}", ex.Message, ex.StackTrace)
