@@ -146,7 +146,6 @@ Module bsCloseExplorerWindows
                         End If
 
                         For Each kvp As KeyValuePair(Of IntPtr, String) In dictProcesses
-                            Dim Key As Integer = kvp.Key
                             Dim sExplorerTitle As String = kvp.Value
                             ' Blocks on each title until the user dismisses the box.
                             MsgBox(sExplorerTitle)
